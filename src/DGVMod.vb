@@ -131,6 +131,12 @@ Public Class DGVMod
         Return MyBase.ProcessDataGridViewKey(e)
     End Function
 
+    Protected Overrides Sub OnCellValidating(ByVal e As DataGridViewCellValidatingEventArgs)
+        ' Mono validates before storing the edited value: store it first, as .NET does.
+        If IsCurrentCellInEditMode Then Me(e.ColumnIndex, e.RowIndex).Value = e.FormattedValue
+        MyBase.OnCellValidating(e)
+    End Sub
+
     Protected Overrides Sub OnCellValidated(ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
         Try
             rw = CurrentCell.RowIndex
@@ -170,7 +176,8 @@ Public Class DGVMod
                         dr.Close()
                     Else
                         MsgBox("CVCB")
-                        CurrentCell = Me(2, rw)
+                        ' Moved once validation is over: setting CurrentCell inside it re-enters.
+                        BeginInvoke(New MethodInvoker(Sub() CurrentCell = Me(2, rw)))
                     End If
 
 

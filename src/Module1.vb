@@ -1,8 +1,7 @@
 Imports system.Data
 Imports system.Data.OleDb
 
-Module Module1
-    Public cn As OleDbConnection
+Partial Module Module1
     Public cmd As OleDbCommand
     Public dr As OleDbDataReader
     Public sql As String
