@@ -165,6 +165,7 @@ Public Class DGVMod
                             Me.Item(2, rw).Value = dr.Item("FORNITORE")
 
                         End While
+                        dr.Close()
                         ' OleDb binds each ? by position, not by name, so the AddWithValue calls
                         ' must follow the order of the ? marks.
                         Dim cmdUpd As New OleDbCommand("UPDATE VENDITE SET ID_FOR = ?, FORNITORE = ? WHERE ID_VEN = ?", cn)
@@ -179,6 +180,7 @@ Public Class DGVMod
                         ' Moved once validation is over: setting CurrentCell inside it re-enters.
                         BeginInvoke(New MethodInvoker(Sub() CurrentCell = Me(2, rw)))
                     End If
+                    dr.Close()
 
 
                 Case 3
@@ -204,6 +206,7 @@ Public Class DGVMod
                             Me.Item(4, rw).Value = dr("ARTICOLO")
 
                         End While
+                        dr.Close()
                         Dim cmdUpd As New OleDbCommand("UPDATE VENDITE SET ID_AR = ?, ARTICOLO = ? WHERE ID_VEN = ?", cn)
                         cmdUpd.Parameters.AddWithValue("ID_AR", If(Me.Item(3, rw).Value, ""))
                         cmdUpd.Parameters.AddWithValue("ARTICOLO", If(Me.Item(4, rw).Value, ""))
@@ -213,6 +216,7 @@ Public Class DGVMod
                     Else
                         MsgBox("CVCB")
                     End If
+                    dr.Close()
 
 
                 Case 5
@@ -233,8 +237,8 @@ Public Class DGVMod
                         Me.Item(12, rw).Value = Val(Me.Item(12, rw).Value) + (Val(My.Forms.Form1.Iva_Text.Text) - Val(Me.Item(12, rw).Value))
                     End If
                     ' Weight × price plus rate percent: 2.5 × 4 = 10, at 22 gives 10 + 10 / 100 ×
-                    ' 22 = 12.2. Val takes only '.' as decimal point, so text '2,5' counts as 2.
-                    Me.Item(8, rw).Value = ((Val(Me.Item(6, rw).Value) * Val(Me.Item(7, rw).Value)) + ((Val(Me.Item(6, rw).Value) * Val(Me.Item(7, rw).Value)) / 100) * Me.Item(12, rw).Value)
+                    ' 22 = 12.2. A decimal comma, as in '2,5', counts as a point.
+                    Me.Item(8, rw).Value = ((Val(Replace(Me.Item(6, rw).Value, ",", ".")) * Val(Replace(Me.Item(7, rw).Value, ",", "."))) + ((Val(Replace(Me.Item(6, rw).Value, ",", ".")) * Val(Replace(Me.Item(7, rw).Value, ",", "."))) / 100) * Me.Item(12, rw).Value)
                     If Me.Item(11, rw).Value > 0 Then
                         Dim cmdUpdPZPRZ As New OleDbCommand("UPDATE VENDITE SET PESO = ?, PREZZO = ?, SUBTOTALE = ? WHERE ID_VEN = ?", cn)
                         cmdUpdPZPRZ.Parameters.AddWithValue("PESO", If(Me.Item(6, rw).Value, ""))
@@ -251,7 +255,7 @@ Public Class DGVMod
                     If Me.Item(12, rw).Value > 0 Then
                         Me.Item(12, rw).Value = Val(Me.Item(12, rw).Value) + (Val(My.Forms.Form1.Iva_Text.Text) - Val(Me.Item(12, rw).Value))
                     End If
-                    Me.Item(8, rw).Value = ((Val(Me.Item(6, rw).Value) * Val(Me.Item(7, rw).Value)) + ((Val(Me.Item(6, rw).Value) * Val(Me.Item(7, rw).Value)) / 100) * Me.Item(12, rw).Value)
+                    Me.Item(8, rw).Value = ((Val(Replace(Me.Item(6, rw).Value, ",", ".")) * Val(Replace(Me.Item(7, rw).Value, ",", "."))) + ((Val(Replace(Me.Item(6, rw).Value, ",", ".")) * Val(Replace(Me.Item(7, rw).Value, ",", "."))) / 100) * Me.Item(12, rw).Value)
                     If Me.Item(11, rw).Value > 0 Then
                         Dim cmdUpdPZPRZ As New OleDbCommand("UPDATE VENDITE SET PESO = ?, PREZZO = ?, SUBTOTALE = ? WHERE ID_VEN = ?", cn)
                         cmdUpdPZPRZ.Parameters.AddWithValue("PESO", If(Me.Item(6, rw).Value, ""))
@@ -280,6 +284,7 @@ Public Class DGVMod
                         Me.Item(10, rw).Value = ""
                         MsgBox("qui ci scriverò qualcosa")
                     End If
+                    dr.Close()
                     ' Unsaved rows are inserted here, even when the customer code is unknown.
                     If Me.Item(11, rw).Value > 0 Then
                         Dim cmdUpdCli As New OleDbCommand("UPDATE VENDITE SET ID_CLI = ?, CLIENTE = ? WHERE ID_VEN = ?", cn)

@@ -113,6 +113,10 @@ Public Class LavoriTests
                 g.CurrentCell = g(6, 0)
                 Digita("2.5")
                 Assert.Equal(10.0, CDbl(g(8, 0).Value), 9)
+                ' A decimal comma counts as a point.
+                g.CurrentCell = g(6, 0)
+                Digita("2,5")
+                Assert.Equal(10.0, CDbl(g(8, 0).Value), 9)
             End Sub)
     End Sub
 
