@@ -2,7 +2,7 @@ Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-Public Class LavoriTests
+Public Class DGVModTests
     Inherits Griglia
 
     Private Function Colonna() As Integer
